@@ -5,11 +5,6 @@ Partial Friend Class DbSmsCompany
     Implements System.ComponentModel.INotifyPropertyChanged
 
     ''' <summary>
-    ''' Listeners subscribe here to learn which property of the record changed.
-    ''' </summary>
-    Public Event PropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
-
-    ''' <summary>
     ''' Fills the record from the current row of drReader, so Read must already have returned True.
     ''' oOrdinals gives each column's position in this reader's result. A negative position means
     ''' the query did not select that column, and the field keeps its default. Ordinals taken from a

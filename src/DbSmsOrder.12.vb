@@ -147,4 +147,47 @@ Partial Class DbSmsOrder : Implements INotifyPropertyChanged
 
     End Function
 
+    ''' <summary>
+    ''' Async twin of LoadFromScalar.
+    ''' </summary>
+    Protected Shared Async Function LoadFromScalarAsync(ByVal scCommand As SqlCommand) As Task(Of Object)
+        Return Await scCommand.ExecuteScalarAsync()
+    End Function
+
+    ''' <summary>
+    ''' Async twin of LoadFromCommand: the first row only, Nothing when there is none.
+    ''' </summary>
+    Protected Shared Async Function LoadFromCommandAsync(ByVal scCommand As SqlCommand) As Task(Of DbSmsOrder)
+        Dim rcRecord As DbSmsOrder = Nothing
+
+        Using drReader As SqlDataReader = Await scCommand.ExecuteReaderAsync()
+            Try
+                If Await drReader.ReadAsync() Then rcRecord = New DbSmsOrder(drReader)
+            Finally
+                drReader.Close()
+            End Try
+        End Using
+
+        Return rcRecord
+    End Function
+
+    ''' <summary>
+    ''' Async twin of LoadFromCommandList: an empty list, not Nothing, when no rows match.
+    ''' </summary>
+    Protected Shared Async Function LoadFromCommandListAsync(ByVal scCommand As SqlCommand) As Task(Of List(Of DbSmsOrder))
+        Dim colRecordList As New List(Of DbSmsOrder)
+
+        Using drReader As SqlDataReader = Await scCommand.ExecuteReaderAsync()
+            Try
+                Do While Await drReader.ReadAsync()
+                    colRecordList.Add(New DbSmsOrder(drReader))
+                Loop
+            Finally
+                drReader.Close()
+            End Try
+        End Using
+
+        Return colRecordList
+    End Function
+
 End Class

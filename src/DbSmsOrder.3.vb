@@ -7,6 +7,12 @@ Partial Friend Class DbSmsOrder
 #Region " SQL Data Accessor "
 
 	''' <summary>
+	''' Creates a new record: m_blnIsNew keeps its initial True, so Save inserts it.
+	''' </summary>
+	Public Sub New()
+	End Sub
+
+	''' <summary>
 	''' Fills the fields from the row the reader is currently on, by column ordinal rather than by
 	''' name. The caller must already have called Read() and still owns the reader, which is neither
 	''' advanced nor closed here. Because the columns are read by position, the SELECT must return

@@ -226,6 +226,21 @@ Partial Friend Class DbSmsOrder
     ''' and parameters.
     ''' </summary>
     Public Shared Function Search(ByVal dOrderedDate As Date?, ByVal dCheckoutDate As Date?, ByVal intCustomerID As Integer?, ByVal strOrderNotes As String, ByVal strOrderSource As String, ByVal strOrderCreationSource As String, ByVal scConnection As SqlConnection, Optional ByVal stTransaction As SqlTransaction = Nothing) As List(Of DbSmsOrder)
+        Using scmdSelect As SqlCommand = CreateSearch(dOrderedDate, dCheckoutDate, intCustomerID, strOrderNotes, strOrderSource, strOrderCreationSource, scConnection, stTransaction)
+            Return LoadFromCommandList(scmdSelect)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Same filters as Search, read asynchronously.
+    ''' </summary>
+    Public Shared Async Function SearchAsync(ByVal dOrderedDate As Date?, ByVal dCheckoutDate As Date?, ByVal intCustomerID As Integer?, ByVal strOrderNotes As String, ByVal strOrderSource As String, ByVal strOrderCreationSource As String, ByVal scConnection As SqlConnection, Optional ByVal stTransaction As SqlTransaction = Nothing) As Task(Of List(Of DbSmsOrder))
+        Using scmdSelect As SqlCommand = CreateSearch(dOrderedDate, dCheckoutDate, intCustomerID, strOrderNotes, strOrderSource, strOrderCreationSource, scConnection, stTransaction)
+            Return Await LoadFromCommandListAsync(scmdSelect)
+        End Using
+    End Function
+
+    Private Shared Function CreateSearch(ByVal dOrderedDate As Date?, ByVal dCheckoutDate As Date?, ByVal intCustomerID As Integer?, ByVal strOrderNotes As String, ByVal strOrderSource As String, ByVal strOrderCreationSource As String, ByVal scConnection As SqlConnection, ByVal stTransaction As SqlTransaction) As SqlCommand
 
         Dim astrWhere As New List(Of String)()
         Dim aprmParameters As New List(Of SqlParameter)()
@@ -276,11 +291,9 @@ Partial Friend Class DbSmsOrder
         End If
 
         ' Each filter was added to both lists together, so every condition has its parameters.
-        Using scmdSelect As SqlCommand = CreateSelect(astrWhere.ToArray(), aprmParameters.ToArray(), Nothing, scConnection, stTransaction)
-            ' The Using block disposes the command after the rows are loaded. The connection stays
-            ' open for the caller.
-            Return LoadFromCommandList(scmdSelect)
-        End Using
+        ' The caller disposes the command after the rows are loaded. The connection stays open for
+        ' the caller.
+        Return CreateSelect(astrWhere.ToArray(), aprmParameters.ToArray(), Nothing, scConnection, stTransaction)
 
     End Function
 

@@ -9,6 +9,12 @@ Partial Friend Class DbSmsOrderDetail
 #Region " Members "
 #End Region
 
+    ''' <summary>
+    ''' Creates a new record: m_blnIsNew keeps its initial True, so Save inserts it.
+    ''' </summary>
+    Public Sub New()
+    End Sub
+
     ' Constructor
     Protected Sub New(ByVal drReader As SqlDataReader)
         ' Fields are read by ordinal, so the query behind this reader must return exactly these 46

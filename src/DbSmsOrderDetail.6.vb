@@ -646,6 +646,25 @@ Partial Class DbSmsOrderDetail
     End Using
   End Function
 
+  ''' <summary>
+  ''' Async twin of LoadByOrderID: the order's lines by OrderDetailsID ascending.
+  ''' </summary>
+  Public Shared Async Function LoadByOrderIDAsync( _
+    intOrderID As Integer, _
+    scConnection As SqlConnection, _
+    Optional stTransaction As SqlTransaction = Nothing) As Task(Of List(Of DbSmsOrderDetail))
+
+    Using cmdExec As SqlCommand = CreateSelect( _
+      New String() {"[OrderID] = @OrderID"}, _
+      New SqlParameter() { _
+        CreateParam("@OrderID", SqlDbType.Int, intOrderID) _
+      }, _
+      New String() {"[OrderDetailsID] ASC"}, _
+      scConnection, stTransaction)
+      Return Await LoadFromCommandListAsync(cmdExec)
+    End Using
+  End Function
+
 #End Region
 
 #Region "Ordinals Structure"

@@ -66,6 +66,6 @@ Partial Public Class SMSImport
 
     Public Shared Async Function ImportSpotlessRemoteAsync(strUrl As String, strPassword As String, soOrder As SMSOrder, strRequestPayloadID As String, strSpotlessBranchID As String, strMincomAxis As String) As Task(Of Integer)
         ' This also runs on a thread-pool thread, as ImportRemoteAsync does.
-        Return Await Task.Run(Function() ImportRemote(strUrl, strPassword, soOrder, strRequestPayloadID, strMincomAxis))
+        Return Await Task.Run(Function() ImportSpotlessRemote(strUrl, strPassword, soOrder, strRequestPayloadID, strSpotlessBranchID, strMincomAxis))
     End Function
 End Class

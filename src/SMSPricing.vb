@@ -247,7 +247,7 @@ Public Class SMSPricing
         If objSmsCompany.CompanyPricingLevel = 0 Then
             decResult = objSmsProduct.ProductPrice
         Else
-            decResult = objSmsProduct.ProductPrice(objSmsCompany.CompanyPricingLevel)
+            decResult = objSmsProduct.PriceLvl(objSmsCompany.CompanyPricingLevel)
         End If
 
         '
