@@ -129,7 +129,8 @@ Friend Class Database
     ''' <summary>
     ''' Matches on ProductID and takes the first hit only, so with two lines for the same
     ''' product only the first is updated. Returns False when no line has the product, leaving
-    ''' the caller to add one. Picked weight, count and pick flag are left untouched.
+    ''' the caller to add one. The stored price, picked weight, count and pick flag are left
+    ''' untouched: an update reprices only the lines it adds.
     ''' </summary>
     Friend Shared Function UpdateOrderItem(oiItem As Data.SMSOrderItem, lstOrderItems As List(Of DbSmsOrderDetail)) As Boolean
         Dim dsod As DbSmsOrderDetail = (From i In lstOrderItems Where i.ProductID = oiItem.ProductID Select i).FirstOrDefault
@@ -139,7 +140,6 @@ Friend Class Database
             dsod.OrderItemType = oiItem.ItemType
             dsod.ItemQuantity = oiItem.Qty
             dsod.OrderItemNote = oiItem.ItemNotes
-            dsod.ItemUnitPrice = oiItem.PriceExTax
             dsod.OrderDetailsID = oiItem.OrderDetailsID
             dsod.ExternalOrderLineID = oiItem.ExternalOrderLineID
             Return True

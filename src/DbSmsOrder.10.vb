@@ -8,7 +8,7 @@ Partial Friend Class DbSmsOrder
     ''' <summary>
     ''' Builds the service-side order record from this row plus data loaded separately. The two
     ''' lookups may be Nothing, and a product with no entry in them just leaves the related item
-    ''' fields empty. lstOrderDetails and odOrderDelivery are used without a null check.
+    ''' fields empty. odOrderDelivery may be Nothing; lstOrderDetails is used without a null check.
     ''' </summary>
     Public Function ToSmsOrder(odOrderDelivery As DbSmsOrderDelivery,
                                lstOrderDetails As List(Of DbSmsOrderDetail),
@@ -58,9 +58,8 @@ Partial Friend Class DbSmsOrder
                 .OrderItems.Add(dOrderDetail.ToSmsOrderItem(intAccuracyDigits, CInt(If(xProcessedItem?.LineNumber, 0)), xProduct?.ProductPLUCode, xProduct?.ProductDescription, xProduct?.ProductTax))
             Next
 
-            ' Unlike the lookups, odOrderDelivery has no ?. guard, so the caller must supply a
-            ' delivery row.
-            .DeliveryDetails = odOrderDelivery.ToSmsOrderDelivery()
+            ' An order saved without delivery details has no delivery row and loads with none.
+            .DeliveryDetails = odOrderDelivery?.ToSmsOrderDelivery()
         End With
         Return xSmsOrder
     End Function

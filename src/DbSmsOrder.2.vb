@@ -4,10 +4,10 @@ Partial Friend Class DbSmsOrder
     Implements INotifyPropertyChanged
 
     ''' <summary>
-    ''' A fresh instance counts as new and clean. The dirty flag turns True only when a setter sees
-    ''' a real change.
+    ''' A record built by the parameterless constructor counts as new, one read from the database
+    ''' does not; both start clean. The dirty flag turns True only when a setter sees a real change.
     ''' </summary>
-    Private m_blnIsNew As Boolean = True
+    Private m_blnIsNew As Boolean
 
 
     Public Property OrderExchangeRateDate As Date?

@@ -7,9 +7,10 @@ Partial Friend Class DbSmsOrder
 #Region " SQL Data Accessor "
 
 	''' <summary>
-	''' Creates a new record: m_blnIsNew keeps its initial True, so Save inserts it.
+	''' Creates a new record, which Save inserts.
 	''' </summary>
 	Public Sub New()
+		m_blnIsNew = True
 	End Sub
 
 	''' <summary>

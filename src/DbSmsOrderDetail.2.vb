@@ -10,9 +10,10 @@ Partial Friend Class DbSmsOrderDetail
 #End Region
 
     ''' <summary>
-    ''' Creates a new record: m_blnIsNew keeps its initial True, so Save inserts it.
+    ''' Creates a new record, which Save inserts.
     ''' </summary>
     Public Sub New()
+        m_blnIsNew = True
     End Sub
 
     ' Constructor

@@ -697,9 +697,10 @@ Partial Friend Class DbSmsOrderDetail
 #Region " State Fields "
 
     ''' <summary>
-    ''' A newly created line counts as new until other code sets this to False.
+    ''' A line built by the parameterless constructor counts as new until other code sets this to
+    ''' False; a line read from the database is not new.
     ''' </summary>
-    Private m_blnIsNew As Boolean = True
+    Private m_blnIsNew As Boolean
     ''' <summary>
     ''' Starts False. Every setter except OrderID and ProductID turns it on, and nothing here turns
     ''' it off again. Filling an object through its properties therefore leaves it dirty unless the

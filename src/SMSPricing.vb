@@ -459,9 +459,13 @@ Public Class SMSPricing
 
     End Function
 
+    ''' <summary>
+    ''' The product a resolved line stands for. ResolveProducts has already applied
+    ''' IgnoreInactiveProducts, so an inactive product it let through is found here too.
+    ''' </summary>
     Friend Function GetSmsProduct(intSmsProductID As Integer) As DbSmsProduct
 
-        Return m_prResolver.GetSmsProductByID(intSmsProductID, IgnoreInactiveProducts)
+        Return m_prResolver.GetSmsProductByID(intSmsProductID, False)
 
     End Function
 
