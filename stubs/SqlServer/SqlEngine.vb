@@ -37,6 +37,7 @@ Public Class SqlEngine
         m_scConnection = New SqliteConnection($"Data Source={m_strDatabaseFile};Pooling=False")
         m_scConnection.Open()
         Execute("PRAGMA busy_timeout = 30000")
+        Execute("PRAGMA synchronous = NORMAL")
         m_dicIdentities.Clear()
         m_intTransactionDepth = 0
     End Sub

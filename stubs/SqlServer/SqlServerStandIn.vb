@@ -70,6 +70,7 @@ Public Class SqlServerStandIn
             Dim tcClient As TcpClient
             Try
                 tcClient = Await m_tlListener.AcceptTcpClientAsync()
+                tcClient.NoDelay = True
             Catch ex As Exception
                 Return
             End Try
