@@ -318,7 +318,8 @@ Partial Friend Class DbSmsProduct
     End Property
 
     Private Shared Function GetPriceLvlPropDic() As Dictionary(Of Integer, PropertyInfo)
-        GetPriceLvlPropDic = New Dictionary(Of Integer, PropertyInfo)
+        ' A local dictionary: GetPriceLvlPropDic(intLevel) here would call this function again.
+        Dim dicPriceLvl As New Dictionary(Of Integer, PropertyInfo)
         Dim intLevel As Integer
         For Each piCurr As PropertyInfo In GetType(DbSmsProduct).GetProperties(BindingFlags.Instance Or BindingFlags.Public)
             ' The length check skips the default property "PriceLvl" itself, whose name is exactly
@@ -327,9 +328,10 @@ Partial Friend Class DbSmsProduct
             If (piCurr.Name.Length > 8) AndAlso piCurr.Name.ToLower.StartsWith("pricelvl") AndAlso Integer.TryParse(piCurr.Name.Substring(8), intLevel) Then
                 ' Assigning by key rather than calling Add means a second property with the same
                 ' number replaces the first instead of throwing.
-                GetPriceLvlPropDic(intLevel) = piCurr
+                dicPriceLvl(intLevel) = piCurr
             End If
         Next piCurr
+        Return dicPriceLvl
     End Function
 #End Region
 
