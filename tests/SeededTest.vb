@@ -35,7 +35,7 @@ Public MustInherit Class SeededTest
             .DeliveryDetails = New SMSOrderDelivery With {.FirstName = "Jo", .LastName = "Smith", .Address1 = "1 Quay St", .City = "Hobart", .Postcode = "7000", .Email = "jo@example.com"}}
     End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
         m_scSms.Dispose()
         m_scPcs.Dispose()
         m_dbDatabases.Dispose()
