@@ -270,12 +270,12 @@ Public Class SqlEngine
                 End While
                 srResult.Columns = New List(Of TdsColumn)
                 For intIndex As Integer = 0 To drReader.FieldCount - 1
-                    Dim strType As String = astrDeclared(intIndex)
-                    If strType Is Nothing Then strType = InferType(srResult.Rows.Select(Function(aoRow) aoRow(intIndex)))
+                    Dim intColumn As Integer = intIndex
+                    Dim strType As String = astrDeclared(intColumn)
+                    If strType Is Nothing Then strType = InferType(srResult.Rows.Select(Function(aoRow) aoRow(intColumn)))
                     srResult.Columns.Add(New TdsColumn With {.Name = drReader.GetName(intIndex), .Type = SqlColumnType.Parse(strType)})
                 Next
                 srResult.RowCount = If(drReader.RecordsAffected >= 0, drReader.RecordsAffected, srResult.Rows.Count)
-                If drReader.RecordsAffected < 0 Then srResult.RowCount = srResult.Rows.Count
                 srResult.HasCount = True
                 Return srResult
             End Using
