@@ -205,9 +205,6 @@ Public Class SqlEngine
         For Each strVariable As String In m_lstTableVariables
             strStatement = Regex.Replace(strStatement, "(?<![\w\[])" & Regex.Escape(strVariable) & "\b", "[" & strVariable & "]")
         Next
-        strStatement = Regex.Replace(strStatement, "(?<=[\s(,=])N'", "'")
-        strStatement = Regex.Replace(strStatement, "\bISNULL\s*\(", "IFNULL(", RegexOptions.IgnoreCase)
-        strStatement = Regex.Replace(strStatement, "\bGETDATE\s*\(\s*\)", "strftime('%Y-%m-%d %H:%M:%f0000', 'now', 'localtime')", RegexOptions.IgnoreCase)
         Return strStatement
     End Function
 
@@ -349,15 +346,10 @@ Public Class SqlEngine
                 For Each alPair As Long() In lstPairs
                     dicParams("@__s") = alPair(0) : dicParams("@__d") = alPair(1)
                     Dim dicBefore As Dictionary(Of String, Object) = LoadRow(strTarget, alPair(1))
-                    If Regex.IsMatch(strAction, "^DELETE$", RegexOptions.IgnoreCase) Then
-                        If Query($"SELECT 1 FROM {strTarget} AS {strTargetAlias}, {strSource} AS {strSourceAlias} WHERE {strTargetAlias}.rowid = @__d AND {strSourceAlias}.rowid = @__s AND ({strCondition})", dicParams).Rows.Count = 0 Then Continue For
-                        Query($"DELETE FROM {strTarget} WHERE rowid = @__d", dicParams)
-                        lstChanges.Add(Tuple.Create("DELETE", CType(alPair(0), Long?), dicBefore, CType(Nothing, Dictionary(Of String, Object))))
-                    Else
-                        Dim strSet As String = String.Join(", ", SplitTopLevel(Regex.Replace(strAction, "^UPDATE\s+SET\s+", "", RegexOptions.IgnoreCase), ","c).Select(Function(strAssign) Regex.Replace(strAssign.Trim(), "^\w+\.", "")))
-                        If Query($"UPDATE {strTarget} AS {strTargetAlias} SET {strSet} FROM {strSource} AS {strSourceAlias} WHERE {strTargetAlias}.rowid = @__d AND {strSourceAlias}.rowid = @__s AND ({strCondition})", dicParams).RowCount > 0 Then
-                            lstChanges.Add(Tuple.Create("UPDATE", CType(alPair(0), Long?), dicBefore, LoadRow(strTarget, alPair(1))))
-                        End If
+                    ' WHEN MATCHED ... THEN UPDATE SET d.[a] = s.[a], ...: SQLite's SET takes bare names.
+                    Dim strSet As String = String.Join(", ", SplitTopLevel(Regex.Replace(strAction, "^UPDATE\s+SET\s+", "", RegexOptions.IgnoreCase), ","c).Select(Function(strAssign) Regex.Replace(strAssign.Trim(), "^\w+\.", "")))
+                    If Query($"UPDATE {strTarget} AS {strTargetAlias} SET {strSet} FROM {strSource} AS {strSourceAlias} WHERE {strTargetAlias}.rowid = @__d AND {strSourceAlias}.rowid = @__s AND ({strCondition})", dicParams).RowCount > 0 Then
+                        lstChanges.Add(Tuple.Create("UPDATE", CType(alPair(0), Long?), dicBefore, LoadRow(strTarget, alPair(1))))
                     End If
                 Next
             ElseIf mClause.Groups(2).Value.ToUpperInvariant() = "SOURCE" Then
