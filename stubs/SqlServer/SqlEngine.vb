@@ -21,11 +21,6 @@ Public Class SqlEngine
     ' Identity columns of this session's temp tables: table name -> (column, next value, step).
     Private ReadOnly m_dicIdentities As New Dictionary(Of String, Tuple(Of String, Long, Long))(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly m_lstTableVariables As New List(Of String)
-    Public ReadOnly Property InTransaction As Boolean
-        Get
-            Return m_intTransactionDepth > 0
-        End Get
-    End Property
     Private m_intTransactionDepth As Integer
 
     Public Sub New(strDatabaseFile As String)
