@@ -275,19 +275,19 @@ Partial Friend Class DbSmsOrder
             ' Backslash is escaped first. Doing it later would double the backslashes that the
             ' following Replace calls add. For example, "50%" becomes "%50\%%", which matches the
             ' literal text 50% anywhere in the note.
-            aprmParameters.Add(CreateParam("@OrderNotes", SqlDbType.NVarChar, "%" & strOrderNotes.Replace("\", "\\").Replace("%", "\%").Replace("[", "\[").Replace("]", "\]") & "%"))
+            aprmParameters.Add(CreateParam("@OrderNotes", SqlDbType.NVarChar, "%" & strOrderNotes.Replace("\", "\\").Replace("%", "\%").Replace("_", "\_").Replace("[", "\[").Replace("]", "\]") & "%"))
         End If
 
         If strOrderSource IsNot Nothing Then
             ' Uses the same escaping and contains-match as the notes filter.
             astrWhere.Add("[OrderSource] LIKE @OrderSource ESCAPE '\'")
-            aprmParameters.Add(CreateParam("@OrderSource", SqlDbType.NVarChar, "%" & strOrderSource.Replace("\", "\\").Replace("%", "\%").Replace("[", "\[").Replace("]", "\]") & "%"))
+            aprmParameters.Add(CreateParam("@OrderSource", SqlDbType.NVarChar, "%" & strOrderSource.Replace("\", "\\").Replace("%", "\%").Replace("_", "\_").Replace("[", "\[").Replace("]", "\]") & "%"))
         End If
 
         If strOrderCreationSource IsNot Nothing Then
             ' The argument name differs from the column name it filters, [OrderCreatedSource].
             astrWhere.Add("[OrderCreatedSource] LIKE @OrderCreatedSource ESCAPE '\'")
-            aprmParameters.Add(CreateParam("@OrderCreatedSource", SqlDbType.NVarChar, "%" & strOrderCreationSource.Replace("\", "\\").Replace("%", "\%").Replace("[", "\[").Replace("]", "\]") & "%"))
+            aprmParameters.Add(CreateParam("@OrderCreatedSource", SqlDbType.NVarChar, "%" & strOrderCreationSource.Replace("\", "\\").Replace("%", "\%").Replace("_", "\_").Replace("[", "\[").Replace("]", "\]") & "%"))
         End If
 
         ' Each filter was added to both lists together, so every condition has its parameters.
