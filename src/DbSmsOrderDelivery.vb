@@ -1216,8 +1216,8 @@ Friend Class DbSmsOrderDelivery
 			.Postcode = Me.OrderDeliveryPostcode,
 			.Phone = Me.OrderDeliveryPhone,
 			.AllowMarketing = Me.OrderDeliveryAllowMarketing,
-			.Completed = Me.OrderDeliveryCompleted.Value,
-			.Paid = Me.OrderDeliveryPaid.Value,
+			.Completed = Me.OrderDeliveryCompleted.GetValueOrDefault(),
+			.Paid = Me.OrderDeliveryPaid.GetValueOrDefault(),
 			.PaymentReference = Me.OrderDeliveryPaymentReference,
 			.PaymentAmount = Me.OrderDeliveryPaymentAmount,
 			.ExternalIdentifier = Me.OrderDeliveryExternalIdentifier
