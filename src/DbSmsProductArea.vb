@@ -136,7 +136,7 @@ Friend Class DbSmsProductArea
 	''' Positions follow the Add order in CreateInsert. A missing sort order is sent as DBNull.
 	''' </summary>
 	Protected Sub SetParamsInsert(ByVal scCommand As SqlCommand)
-		scCommand.Parameters(0).Value = m_strProductAreaDescription
+		scCommand.Parameters(0).Value = If(m_strProductAreaDescription IsNot Nothing, CType(m_strProductAreaDescription, Object), DBNull.Value)
 		scCommand.Parameters(1).Value = m_blnProductAreaActive
 		scCommand.Parameters(2).Value = If(m_intProductAreaSortOrder.HasValue, CType(m_intProductAreaSortOrder.Value, Object), DBNull.Value)
 	End Sub
@@ -146,7 +146,7 @@ Friend Class DbSmsProductArea
 	''' </summary>
 	Protected Sub SetParamsUpdate(ByVal scCommand As SqlCommand)
 		scCommand.Parameters(0).Value = m_intProductAreaID
-		scCommand.Parameters(1).Value = m_strProductAreaDescription
+		scCommand.Parameters(1).Value = If(m_strProductAreaDescription IsNot Nothing, CType(m_strProductAreaDescription, Object), DBNull.Value)
 		scCommand.Parameters(2).Value = m_blnProductAreaActive
 		scCommand.Parameters(3).Value = If(m_intProductAreaSortOrder.HasValue, CType(m_intProductAreaSortOrder.Value, Object), DBNull.Value)
 	End Sub
