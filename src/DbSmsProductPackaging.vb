@@ -106,7 +106,7 @@ Friend Class DbSmsProductPackaging
 	Protected Sub SetParamsInsert(scCommand As SqlCommand)
 		' Parameters are set by position, so the order must match the Add calls in CreateInsert,
 		' CreateUpdate and CreateDelete.
-		scCommand.Parameters(0).Value = m_strProductPackaging
+		scCommand.Parameters(0).Value = If(CObj(m_strProductPackaging), DBNull.Value)
 	End Sub
 
 	''' <summary>
@@ -114,7 +114,7 @@ Friend Class DbSmsProductPackaging
 	''' </summary>
 	Protected Sub SetParamsUpdate(scCommand As SqlCommand)
 		scCommand.Parameters(0).Value = m_intProductPackagingID
-		scCommand.Parameters(1).Value = m_strProductPackaging
+		scCommand.Parameters(1).Value = If(CObj(m_strProductPackaging), DBNull.Value)
 	End Sub
 
 	''' <summary>
