@@ -124,6 +124,7 @@ Class ProductResolver
         For Each soiOrderItem As SMSOrderItem In soOrder.OrderItems
 
             strFailureReason = Nothing
+            spSmsProduct = Nothing
             If soiOrderItem.ProductID > 0 Then
                 spSmsProduct = GetSmsProductByID(soiOrderItem.ProductID, False)
                 If spSmsProduct Is Nothing Then
