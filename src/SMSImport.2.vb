@@ -256,6 +256,9 @@ Partial Public Class SMSImport
             If soOrder.EmployeeID <= 0 Then soOrder.EmployeeID = pricing.ImportEmployeeID
 
             dbOrder = DbSmsOrder.LoadByID(soOrder.OrderID, scSmsConnection, stSmsTransaction)
+            If dbOrder Is Nothing Then
+                Throw New SMSImportException("Order not found in database.", soOrder)
+            End If
             ' When blnIgnoreInactiveOrders is False, inactive orders are updated like any other
             ' order.
             If blnIgnoreInactiveOrders AndAlso dbOrder.OrderInactive = True Then
@@ -293,7 +296,7 @@ Partial Public Class SMSImport
                 'Saved items that are no longer in soOrder.OrderItems are added to the list to delete
                 For Each dbDetail In dbOrderDetailList
                     If Not lookupNewItems.ContainsKey(dbDetail.ProductID) Then
-                        dbOrderDetailsToDelete.Add(dbOrderDetailLookup.Item(dbDetail.ProductID))
+                        dbOrderDetailsToDelete.Add(dbDetail)
                     End If
                 Next
 
@@ -541,8 +544,8 @@ Partial Public Class SMSImport
                 Catch
                     ' On any failure both transactions are rolled back and the exception is
                     ' rethrown unchanged.
-                    stPcsTransaction.Rollback()
-                    stSmsTransaction.Rollback()
+                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
                     Throw
 
                 End Try
