@@ -63,6 +63,7 @@ Partial Public Class SMSImport
             ' Import the Order
             ' Load the current values as they stand
             Dim dbOrder As DbSmsOrder = Await DbSmsOrder.LoadByIDAsync(soOrder.OrderID, scSmsConnection, stSmsTransaction)
+            If dbOrder Is Nothing Then Throw New SMSImportException("Order not found in database.", soOrder)
             ' If the order was set to inactive in the database and we are instructed to not import inactive orders, then return an error.
             If blnIgnoreInactiveOrders AndAlso dbOrder.OrderInactive Then Throw New SMSImportException("Order cannot be updated! It has been set to inactive.", soOrder)
             Dim l_dboDetails As List(Of DbSmsOrderDetail) = Await DbSmsOrderDetail.LoadByOrderIDAsync(soOrder.OrderID, scSmsConnection, stSmsTransaction)
