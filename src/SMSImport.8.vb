@@ -79,8 +79,8 @@ Partial Public Class SMSImport
     End Function
 
     Public Shared Async Function ImportIgnoreMissingAsync(scSmsConnection As SqlClient.SqlConnection, scPcsConnection As SqlClient.SqlConnection, soOrder As Data.SMSOrder) As Task(Of ImportResult)
-        ' Any exception rolls back both transactions and is rethrown, so neither database
-        ' keeps a partial import.
+        ' Any exception rolls back whichever transactions are still open and is rethrown, so
+        ' neither database keeps a partial import.
         Using stSms = scSmsConnection.BeginTransaction, stPcs = scPcsConnection.BeginTransaction
 
             Try
@@ -91,8 +91,8 @@ Partial Public Class SMSImport
                 Return imrResult
 
             Catch
-                stPcs.Rollback()
-                stSms.Rollback()
+                If stPcs.Connection IsNot Nothing Then stPcs.Rollback()
+                If stSms.Connection IsNot Nothing Then stSms.Rollback()
                 Throw
             End Try
 
@@ -111,8 +111,8 @@ Partial Public Class SMSImport
                 Return imrResult.OrderID
 
             Catch
-                stPcs.Rollback()
-                stSms.Rollback()
+                If stPcs.Connection IsNot Nothing Then stPcs.Rollback()
+                If stSms.Connection IsNot Nothing Then stSms.Rollback()
                 Throw
             End Try
 
