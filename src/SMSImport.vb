@@ -110,10 +110,14 @@ Partial Public Class SMSImport
                 strAuth = SMSImport.GenerateAuth(chChallenge.ChallengeMember, strPassword)
 
                 ' Nothing from upResult is read until the channel is closed. If Receive throws,
-                ' the Finally still closes the channel and the result is never examined.
+                ' the Finally still closes or aborts the channel and the result is never examined.
                 upResult = svcEndpointBehavior.Receive(chChallenge.Nonce, strAuth, soReceiverOrder)
             Finally
-                svcEndpointBehavior.Close()
+                If svcEndpointBehavior.State = CommunicationState.Faulted Then
+                    svcEndpointBehavior.Abort()
+                Else
+                    svcEndpointBehavior.Close()
+                End If
             End Try
 
             If Not upResult.Successful Then
@@ -167,7 +171,8 @@ Partial Public Class SMSImport
     End Function
 
     ''' <summary>
-    ''' Owns both transactions. PCS commits before SMS, and on any failure both are rolled back and
+    ''' Owns both transactions. PCS commits before SMS, and on any failure each transaction not yet
+    ''' committed is rolled back and
     ''' the exception rethrown. Both connections must already be open for BeginTransaction to
     ''' succeed.
     ''' </summary>
@@ -184,8 +189,8 @@ Partial Public Class SMSImport
 
                     Return iOrderID
                 Catch
-                    stPcsTransaction.Rollback()
-                    stSmsTransaction.Rollback()
+                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
 
                     Throw
                 End Try
