@@ -353,7 +353,7 @@ Public Class SMSPricing
                             ' custom value 10 and rebate 20 gives (50 + 10) / 0.8 = 75. The
                             ' custom text is parsed with the current culture, and text that
                             ' does not parse leaves the rebate result unchanged.
-                            decResult = (decFinalPrice + decRebate) / (1 - (objSmsCompany.CompanyRebate / 100))
+                            decResult = (decFinalPrice + decRebate) / (1 - (objSmsCompany.CompanyRebate.GetValueOrDefault() / 100))
                         End If
                     End If
                 End If
