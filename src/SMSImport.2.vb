@@ -542,7 +542,7 @@ Partial Public Class SMSImport
                     stSmsTransaction.Commit()
                     Return ir
                 Catch
-                    ' On any failure both transactions are rolled back and the exception is
+                    ' On any failure each transaction still open is rolled back and the exception is
                     ' rethrown unchanged.
                     If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
                     If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()

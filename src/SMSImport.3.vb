@@ -82,8 +82,8 @@ Partial Public Class SMSImport
                     _trPcs.Commit()
                     _trSms.Commit()
                 Catch
-                    _trPcs.Rollback()
-                    _trSms.Rollback()
+                    If _trPcs.Connection IsNot Nothing Then _trPcs.Rollback()
+                    If _trSms.Connection IsNot Nothing Then _trSms.Rollback()
                     Throw
                 End Try
 
@@ -108,8 +108,8 @@ Partial Public Class SMSImport
                     _trPcs.Commit()
                     _trSms.Commit()
                 Catch
-                    _trPcs.Rollback()
-                    _trSms.Rollback()
+                    If _trPcs.Connection IsNot Nothing Then _trPcs.Rollback()
+                    If _trSms.Connection IsNot Nothing Then _trSms.Rollback()
                     Throw
                 End Try
 
@@ -138,8 +138,8 @@ Partial Public Class SMSImport
                     _trPcs.Commit()
                     _trSms.Commit()
                 Catch
-                    _trPcs.Rollback()
-                    _trSms.Rollback()
+                    If _trPcs.Connection IsNot Nothing Then _trPcs.Rollback()
+                    If _trSms.Connection IsNot Nothing Then _trSms.Rollback()
                     Throw
                 End Try
 

@@ -14,8 +14,8 @@ Partial Public Class SMSImport
                 stPcsTransaction.Commit()
                 stSmsTransaction.Commit()
             Catch
-                stPcsTransaction.Rollback()
-                stSmsTransaction.Rollback()
+                If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
                 Throw
             End Try
         End Using
@@ -38,8 +38,8 @@ Partial Public Class SMSImport
                 stSmsTransaction.Commit()
                 Return irResult
             Catch
-                stPcsTransaction.Rollback()
-                stSmsTransaction.Rollback()
+                If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
                 Throw
             End Try
         End Using

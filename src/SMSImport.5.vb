@@ -35,10 +35,10 @@ Partial Public Class SMSImport
                     objSmsTxn.Commit()
                     Return intOrderID
                 Catch
-                    ' Both transactions are rolled back and the original exception is rethrown, so
+                    ' Each transaction still open is rolled back and the original exception is rethrown, so
                     ' the caller still sees why the import failed.
-                    objPcsTxn.Rollback()
-                    objSmsTxn.Rollback()
+                    If objPcsTxn.Connection IsNot Nothing Then objPcsTxn.Rollback()
+                    If objSmsTxn.Connection IsNot Nothing Then objSmsTxn.Rollback()
                     Throw
                 End Try
             End Using
@@ -71,8 +71,8 @@ Partial Public Class SMSImport
                     objSmsTxn.Commit()
                     Return intOrderID
                 Catch
-                    objPcsTxn.Rollback()
-                    objSmsTxn.Rollback()
+                    If objPcsTxn.Connection IsNot Nothing Then objPcsTxn.Rollback()
+                    If objSmsTxn.Connection IsNot Nothing Then objSmsTxn.Rollback()
                     Throw
                 End Try
             End Using

@@ -25,10 +25,10 @@ Partial Public Class SMSImport
                     Return intResult
 
                 Catch
-                    ' On any failure, both transactions are rolled back and the original exception
+                    ' On any failure, each transaction still open is rolled back and the original exception
                     ' is rethrown unchanged.
-                    stPcsTransaction.Rollback()
-                    stSmsTransaction.Rollback()
+                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
                     Throw
                 End Try
             End Using

@@ -216,8 +216,8 @@ Partial Public Class SMSImport
 
                     Return resResult
                 Catch
-                    stPcsTransaction.Rollback()
-                    stSmsTransaction.Rollback()
+                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
 
                     Throw
                 End Try
@@ -241,8 +241,8 @@ Partial Public Class SMSImport
 
                     Return iOrderID
                 Catch
-                    stPcsTransaction.Rollback()
-                    stSmsTransaction.Rollback()
+                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
 
                     Throw
                 End Try
@@ -263,8 +263,8 @@ Partial Public Class SMSImport
 
                     Return resResult
                 Catch
-                    stPcsTransaction.Rollback()
-                    stSmsTransaction.Rollback()
+                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
 
                     Throw
                 End Try
@@ -343,8 +343,8 @@ Partial Public Class SMSImport
                     stPcsTransaction.Commit()
                     stSmsTransaction.Commit()
                 Catch
-                    stPcsTransaction.Rollback()
-                    stSmsTransaction.Rollback()
+                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
 
                     Throw
                 End Try
@@ -369,8 +369,8 @@ Partial Public Class SMSImport
 
                     Return resResult
                 Catch
-                    stPcsTransaction.Rollback()
-                    stSmsTransaction.Rollback()
+                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
 
                     Throw
                 End Try
@@ -387,8 +387,8 @@ Partial Public Class SMSImport
                     stPcsTransaction.Commit()
                     stSmsTransaction.Commit()
                 Catch
-                    stPcsTransaction.Rollback()
-                    stSmsTransaction.Rollback()
+                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
 
                     Throw
                 End Try
@@ -415,8 +415,8 @@ Partial Public Class SMSImport
                     stPcsTransaction.Commit()
                     stSmsTransaction.Commit()
                 Catch
-                    stPcsTransaction.Rollback()
-                    stSmsTransaction.Rollback()
+                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
 
                     Throw
                 End Try
@@ -437,8 +437,8 @@ Partial Public Class SMSImport
 
                     Return resResult
                 Catch
-                    stPcsTransaction.Rollback()
-                    stSmsTransaction.Rollback()
+                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
 
                     Throw
                 End Try
@@ -650,8 +650,8 @@ Partial Public Class SMSImport
 
                     Return iOrderID
                 Catch
-                    stPcsTransaction.Rollback()
-                    stSmsTransaction.Rollback()
+                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
 
                     Throw
                 End Try
@@ -682,8 +682,8 @@ Partial Public Class SMSImport
 
                     Return iOrderID
                 Catch
-                    stPcsTransaction.Rollback()
-                    stSmsTransaction.Rollback()
+                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
+                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
 
                     Throw
                 End Try
