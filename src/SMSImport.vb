@@ -580,7 +580,11 @@ Partial Public Class SMSImport
                 ' The payload ID, branch ID and axis value are passed through unchanged.
                 upResult = svcEndpointBehavior.Receive(chChallenge.Nonce, strAuth, soReceiverOrder, strRequestPayloadID, strSpotlessBranchID, strMincomAxis)
             Finally
-                svcEndpointBehavior.Close()
+                If svcEndpointBehavior.State = CommunicationState.Faulted Then
+                    svcEndpointBehavior.Abort()
+                Else
+                    svcEndpointBehavior.Close()
+                End If
             End Try
 
             If Not upResult.Successful Then
