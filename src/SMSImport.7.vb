@@ -94,7 +94,7 @@ Partial Public Class SMSImport
             For Each dbo As DbSmsOrderDetail In l_dboDetails
                 ' Details whose product is no longer on the order are taken out before
                 ' UpdateOrderItem runs, so it only sees details that are still wanted.
-                If Not dicItems.ContainsKey(dbo.ProductID) Then l_removedProducts.Add(dicDetails(dbo.ProductID))
+                If Not dicItems.ContainsKey(dbo.ProductID) Then l_removedProducts.Add(dbo)
             Next dbo
             For Each dbo As DbSmsOrderDetail In l_removedProducts
                 l_dboDetails.Remove(dbo)
