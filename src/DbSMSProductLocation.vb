@@ -96,14 +96,14 @@ Friend Class DbSmsProductLocation
 
 	Protected Sub SetParamsInsert(scCommand As System.Data.SqlClient.SqlCommand)
 		' Parameter positions must follow the Add order in CreateInsert.
-		scCommand.Parameters(0).Value = m_strProductLocationDescription
+		scCommand.Parameters(0).Value = If(m_strProductLocationDescription IsNot Nothing, CType(m_strProductLocationDescription, Object), DBNull.Value)
 		scCommand.Parameters(1).Value = m_blnProductLocationActive
 
 	End Sub
 	Protected Sub SetParamsUpdate(scCommand As System.Data.SqlClient.SqlCommand)
 		' Positions follow CreateUpdate, where the ID is parameter 0.
 		scCommand.Parameters(0).Value = m_intProductLocationID
-		scCommand.Parameters(1).Value = m_strProductLocationDescription
+		scCommand.Parameters(1).Value = If(m_strProductLocationDescription IsNot Nothing, CType(m_strProductLocationDescription, Object), DBNull.Value)
 		scCommand.Parameters(2).Value = m_blnProductLocationActive
 
 	End Sub

@@ -132,14 +132,14 @@ Friend Class DbSmsSpecies
 
   Protected Sub SetParamsInsert(scCommand As SqlCommand)
     ' Parameters are filled by position and must follow the Add order in CreateInsert.
-    scCommand.Parameters(0).Value = m_strSpecieDescription
+    scCommand.Parameters(0).Value = If(m_strSpecieDescription IsNot Nothing, CType(m_strSpecieDescription, Object), DBNull.Value)
     scCommand.Parameters(1).Value = m_blnSpecieActive
   End Sub
 
   Protected Sub SetParamsUpdate(scCommand As SqlCommand)
     ' Positions follow the Add order in CreateUpdate: code, description, active.
     scCommand.Parameters(0).Value = m_shtSpecieCode
-    scCommand.Parameters(1).Value = m_strSpecieDescription
+    scCommand.Parameters(1).Value = If(m_strSpecieDescription IsNot Nothing, CType(m_strSpecieDescription, Object), DBNull.Value)
     scCommand.Parameters(2).Value = m_blnSpecieActive
   End Sub
 
