@@ -16,6 +16,9 @@ Public Class OrderTests
         Assert.Equal({2.4D, 3.25D}, soLoaded.OrderItems.Select(Function(soi) soi.PriceExTax).ToArray())
         Assert.Equal("Smith", soLoaded.DeliveryDetails.LastName)
         Assert.Equal("Hobart", soLoaded.DeliveryDetails.City)
+
+        Databases.Execute(m_scSms, "UPDATE [OrdersDelivery] SET [OrderDeliveryCompleted] = NULL, [OrderDeliveryPaid] = NULL")
+        Assert.False(SMSImport.LoadOrder(intOrderID, m_scSms).DeliveryDetails.Paid)
     End Sub
 
     <Fact>
@@ -210,6 +213,7 @@ Public Class OrderTests
         Assert.Equal({intSecond}, afnIDs(SMSImport.SearchOrders(m_scSms, Nothing, strOrderNotes:="50% [STAFF]")))
         Assert.Empty(SMSImport.SearchOrders(m_scSms, Nothing, strOrderNotes:="0%]["))
         Assert.Equal({intSecond}, afnIDs(SMSImport.SearchOrders(m_scSms, Nothing, strOrderSource:="phon")))
+        Assert.Empty(SMSImport.SearchOrders(m_scSms, Nothing, strOrderSource:="_hone"))
         Assert.Equal({intFirst, intThird}, afnIDs(Await SMSImport.SearchOrdersAsync(m_scSms, Nothing, strOrderCreationSource:="Shop")))
         Assert.Equal({intFirst}, afnIDs(SMSImport.SearchOrders(m_scSms, Nothing, New Date(2026, 12, 1), New Date(2026, 12, 2), 10, "back", "Web", "Shop")))
     End Function

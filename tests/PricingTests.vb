@@ -20,6 +20,15 @@ Public Class PricingTests
     End Sub
 
     <Fact>
+    Public Sub PriceItem_ForTheDBCGroupWithoutARebate_AddsTheProductsCustomAmount()
+        Databases.Seed(m_scSms, "Config", New Dictionary(Of String, Object) From {{"fldConfigKey", "DefaultCustomerCustomization"}, {"fldConfigValue", "DBC"}})
+        Databases.Seed(m_scSms, "Company", New Dictionary(Of String, Object) From {{"CompanyID", 12}, {"GroupID", 20}, {"CompanyRebate", Nothing}})
+        Databases.Execute(m_scSms, "UPDATE [Product] SET [ProductCustomText5] = @Amount WHERE [ProductID] = @ProductID", "@Amount", "0.5", "@ProductID", 101)
+
+        Assert.Equal(3D, SMSPricing.Create(m_scPcs, m_scSms).PriceItem(12, 101, Date.Today))
+    End Sub
+
+    <Fact>
     Public Async Function PriceItem_TakesAProductExceptionOnlyInsideItsDateWindow() As Task
         SeedException(1.9D, New Date(2026, 12, 1), New Date(2026, 12, 8))
 
