@@ -1,4 +1,4 @@
-''' <summary>Pricing (job 10), the product and customer checks and settings (job 11).</summary>
+''' <summary>Pricing, the product and customer checks and the settings.</summary>
 Public Class PricingTests
     Inherits SeededTest
 

@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Net.Sockets
 
 ''' <summary>
-''' Sending orders to a remote receiver (jobs 8 and 9): the receiver stand-in (stubs/Receiver)
+''' Sending orders to a remote receiver: the receiver stand-in (stubs/Receiver)
 ''' imports into the seeded databases on the SQL Server stand-in.
 ''' </summary>
 Public Class RemoteImportTests

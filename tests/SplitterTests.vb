@@ -1,4 +1,4 @@
-''' <summary>Splitting an order by the customer's company order group (job 12).</summary>
+''' <summary>Splitting an order by the customer's company order group.</summary>
 Public Class SplitterTests
     Inherits SeededTest
 

@@ -1,4 +1,4 @@
-''' <summary>Importing a Spotless order (job 7).</summary>
+''' <summary>Importing a Spotless order.</summary>
 Public Class SpotlessTests
     Inherits SeededTest
 
