@@ -96,27 +96,27 @@ Partial Public Class SMSImport
             Next
 
             ' strUrl is used as given, with a default BasicHttpBinding.
-            Dim svcEndpointBehavior As New Receiver_General.ReceiveSoapClient(New BasicHttpBinding, New EndpointAddress(strUrl))
+            Dim svcClient As New Receiver_General.ReceiveSoapClient(New BasicHttpBinding, New EndpointAddress(strUrl))
             Dim chChallenge As Receiver_General.Challenge
             Dim strAuth As String
             Dim upResult As Receiver_General.UploadResult
 
-            svcEndpointBehavior.Open()
+            svcClient.Open()
             Try
                 ' Each upload needs a fresh GetChallenge round trip. The nonce and the auth string
                 ' sent with Receive must both come from this same challenge.
-                chChallenge = svcEndpointBehavior.GetChallenge()
+                chChallenge = svcClient.GetChallenge()
 
                 strAuth = SMSImport.GenerateAuth(chChallenge.ChallengeMember, strPassword)
 
                 ' Nothing from upResult is read until the channel is closed. If Receive throws,
                 ' the Finally still closes or aborts the channel and the result is never examined.
-                upResult = svcEndpointBehavior.Receive(chChallenge.Nonce, strAuth, soReceiverOrder)
+                upResult = svcClient.Receive(chChallenge.Nonce, strAuth, soReceiverOrder)
             Finally
-                If svcEndpointBehavior.State = CommunicationState.Faulted Then
-                    svcEndpointBehavior.Abort()
+                If svcClient.State = CommunicationState.Faulted Then
+                    svcClient.Abort()
                 Else
-                    svcEndpointBehavior.Close()
+                    svcClient.Close()
                 End If
             End Try
 
@@ -566,24 +566,24 @@ Partial Public Class SMSImport
                 soReceiverOrder.OrderItems.Add(soiReceiverItem)
             Next
 
-            Dim svcEndpointBehavior As New AldaVel.SpotlessReceiveSoapClient(New BasicHttpBinding, New EndpointAddress(strUrl))
+            Dim svcClient As New AldaVel.SpotlessReceiveSoapClient(New BasicHttpBinding, New EndpointAddress(strUrl))
             Dim chChallenge As AldaVel.Challenge
             Dim strAuth As String
             Dim upResult As AldaVel.UploadResult
 
-            svcEndpointBehavior.Open()
+            svcClient.Open()
             Try
-                chChallenge = svcEndpointBehavior.GetChallenge()
+                chChallenge = svcClient.GetChallenge()
 
                 strAuth = SMSImport.GenerateAuth(chChallenge.ChallengeMember, strPassword)
 
                 ' The payload ID, branch ID and axis value are passed through unchanged.
-                upResult = svcEndpointBehavior.Receive(chChallenge.Nonce, strAuth, soReceiverOrder, strRequestPayloadID, strSpotlessBranchID, strMincomAxis)
+                upResult = svcClient.Receive(chChallenge.Nonce, strAuth, soReceiverOrder, strRequestPayloadID, strSpotlessBranchID, strMincomAxis)
             Finally
-                If svcEndpointBehavior.State = CommunicationState.Faulted Then
-                    svcEndpointBehavior.Abort()
+                If svcClient.State = CommunicationState.Faulted Then
+                    svcClient.Abort()
                 Else
-                    svcEndpointBehavior.Close()
+                    svcClient.Close()
                 End If
             End Try
 
