@@ -61,8 +61,7 @@ Partial Friend Class DbSmsCompany
       ' ****
       Using cmDelete As SqlCommand = CreateBulkDelete(scConnection, stTransaction)
         ' Returns the number of rows the delete command affected.
-        Dim iCount As Integer = Await cmDelete.ExecuteNonQueryAsync()
-        Return iCount
+        Return Await cmDelete.ExecuteNonQueryAsync()
       End Using
 
     Finally

@@ -7,8 +7,7 @@ Partial Class DbSmsCompany
 
 	Protected Shared Async Function LoadFromScalarAsync(scCommand As SqlCommand) As Task(Of Object)
 		' Nothing when no rows come back, DBNull.Value when the first cell is null.
-		Dim dbiScalar = Await scCommand.ExecuteScalarAsync()
-		Return dbiScalar
+		Return Await scCommand.ExecuteScalarAsync()
 	End Function
 	Protected Shared Async Function LoadFromCommandAsync(scCommand As SqlCommand) As Task(Of DbSmsCompany)
 		Dim dbiReturn As DbSmsCompany = Nothing

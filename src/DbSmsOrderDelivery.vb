@@ -1465,8 +1465,7 @@ Friend Class DbSmsOrderDelivery
 			End Using
 
 			Using scDelete As SqlCommand = CreateBulkDelete(scConnection, stTransaction)
-				Dim intAffected As Integer = Await scDelete.ExecuteNonQueryAsync
-				Return intAffected
+				Return Await scDelete.ExecuteNonQueryAsync
 			End Using
 		Finally
 			' Await is not allowed inside Finally, so the blocking drop runs here.
