@@ -172,9 +172,8 @@ Partial Public Class SMSImport
 
     ''' <summary>
     ''' Owns both transactions. PCS commits before SMS, and on any failure each transaction not yet
-    ''' committed is rolled back and
-    ''' the exception rethrown. Both connections must already be open for BeginTransaction to
-    ''' succeed.
+    ''' committed is rolled back and the exception rethrown. Both connections must already be open
+    ''' for BeginTransaction to succeed.
     ''' </summary>
     Public Shared Function Import(scSmsConnection As SqlConnection, scPcsConnection As SqlConnection, soOrder As SMSOrder) As Integer
         Using stSmsTransaction As SqlTransaction = scSmsConnection.BeginTransaction()
