@@ -82,8 +82,7 @@ Partial Public Class SMSImport
                     _trPcs.Commit()
                     _trSms.Commit()
                 Catch
-                    If _trPcs.Connection IsNot Nothing Then _trPcs.Rollback()
-                    If _trSms.Connection IsNot Nothing Then _trSms.Rollback()
+                    RollbackOpen(_trPcs, _trSms)
                     Throw
                 End Try
 
@@ -108,8 +107,7 @@ Partial Public Class SMSImport
                     _trPcs.Commit()
                     _trSms.Commit()
                 Catch
-                    If _trPcs.Connection IsNot Nothing Then _trPcs.Rollback()
-                    If _trSms.Connection IsNot Nothing Then _trSms.Rollback()
+                    RollbackOpen(_trPcs, _trSms)
                     Throw
                 End Try
 
@@ -138,8 +136,7 @@ Partial Public Class SMSImport
                     _trPcs.Commit()
                     _trSms.Commit()
                 Catch
-                    If _trPcs.Connection IsNot Nothing Then _trPcs.Rollback()
-                    If _trSms.Connection IsNot Nothing Then _trSms.Rollback()
+                    RollbackOpen(_trPcs, _trSms)
                     Throw
                 End Try
 

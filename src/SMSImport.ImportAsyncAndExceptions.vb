@@ -91,8 +91,7 @@ Partial Public Class SMSImport
                 Return imrResult
 
             Catch
-                If stPcs.Connection IsNot Nothing Then stPcs.Rollback()
-                If stSms.Connection IsNot Nothing Then stSms.Rollback()
+                RollbackOpen(stPcs, stSms)
                 Throw
             End Try
 
@@ -111,8 +110,7 @@ Partial Public Class SMSImport
                 Return imrResult.OrderID
 
             Catch
-                If stPcs.Connection IsNot Nothing Then stPcs.Rollback()
-                If stSms.Connection IsNot Nothing Then stSms.Rollback()
+                RollbackOpen(stPcs, stSms)
                 Throw
             End Try
 

@@ -83,6 +83,16 @@ Partial Public Class SMSImport
     End Function
 
     ''' <summary>
+    ''' Rolls back each transaction that is still open. One that has already committed or rolled
+    ''' back has no connection, and rolling it back again would throw and hide the real error.
+    ''' </summary>
+    Private Shared Sub RollbackOpen(ParamArray astTransactions As SqlClient.SqlTransaction())
+        For Each stTransaction As SqlClient.SqlTransaction In astTransactions
+            If stTransaction.Connection IsNot Nothing Then stTransaction.Rollback()
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Returns the SHA-256 hash of the challenge followed by the password, UTF-8 encoded, as 64
     ''' uppercase hex characters. Swapping the order of challenge and password changes the result.
     ''' </summary>
@@ -544,8 +554,7 @@ Partial Public Class SMSImport
                 Catch
                     ' On any failure each transaction still open is rolled back and the exception is
                     ' rethrown unchanged.
-                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                    RollbackOpen(stPcsTransaction, stSmsTransaction)
                     Throw
 
                 End Try

@@ -27,8 +27,7 @@ Partial Public Class SMSImport
                 Catch
                     ' On any failure, each transaction still open is rolled back and the original exception
                     ' is rethrown unchanged.
-                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                    RollbackOpen(stPcsTransaction, stSmsTransaction)
                     Throw
                 End Try
             End Using

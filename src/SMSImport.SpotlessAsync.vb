@@ -37,8 +37,7 @@ Partial Public Class SMSImport
                 Catch
                     ' Each transaction still open is rolled back and the original exception is rethrown, so
                     ' the caller still sees why the import failed.
-                    If objPcsTxn.Connection IsNot Nothing Then objPcsTxn.Rollback()
-                    If objSmsTxn.Connection IsNot Nothing Then objSmsTxn.Rollback()
+                    RollbackOpen(objPcsTxn, objSmsTxn)
                     Throw
                 End Try
             End Using
@@ -71,8 +70,7 @@ Partial Public Class SMSImport
                     objSmsTxn.Commit()
                     Return intOrderID
                 Catch
-                    If objPcsTxn.Connection IsNot Nothing Then objPcsTxn.Rollback()
-                    If objSmsTxn.Connection IsNot Nothing Then objSmsTxn.Rollback()
+                    RollbackOpen(objPcsTxn, objSmsTxn)
                     Throw
                 End Try
             End Using

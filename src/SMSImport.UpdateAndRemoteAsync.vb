@@ -14,8 +14,7 @@ Partial Public Class SMSImport
                 stPcsTransaction.Commit()
                 stSmsTransaction.Commit()
             Catch
-                If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                RollbackOpen(stPcsTransaction, stSmsTransaction)
                 Throw
             End Try
         End Using
@@ -38,8 +37,7 @@ Partial Public Class SMSImport
                 stSmsTransaction.Commit()
                 Return irResult
             Catch
-                If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                RollbackOpen(stPcsTransaction, stSmsTransaction)
                 Throw
             End Try
         End Using

@@ -188,8 +188,7 @@ Partial Public Class SMSImport
 
                     Return iOrderID
                 Catch
-                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                    RollbackOpen(stPcsTransaction, stSmsTransaction)
 
                     Throw
                 End Try
@@ -215,8 +214,7 @@ Partial Public Class SMSImport
 
                     Return resResult
                 Catch
-                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                    RollbackOpen(stPcsTransaction, stSmsTransaction)
 
                     Throw
                 End Try
@@ -240,8 +238,7 @@ Partial Public Class SMSImport
 
                     Return iOrderID
                 Catch
-                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                    RollbackOpen(stPcsTransaction, stSmsTransaction)
 
                     Throw
                 End Try
@@ -262,8 +259,7 @@ Partial Public Class SMSImport
 
                     Return resResult
                 Catch
-                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                    RollbackOpen(stPcsTransaction, stSmsTransaction)
 
                     Throw
                 End Try
@@ -342,8 +338,7 @@ Partial Public Class SMSImport
                     stPcsTransaction.Commit()
                     stSmsTransaction.Commit()
                 Catch
-                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                    RollbackOpen(stPcsTransaction, stSmsTransaction)
 
                     Throw
                 End Try
@@ -368,8 +363,7 @@ Partial Public Class SMSImport
 
                     Return resResult
                 Catch
-                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                    RollbackOpen(stPcsTransaction, stSmsTransaction)
 
                     Throw
                 End Try
@@ -386,8 +380,7 @@ Partial Public Class SMSImport
                     stPcsTransaction.Commit()
                     stSmsTransaction.Commit()
                 Catch
-                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                    RollbackOpen(stPcsTransaction, stSmsTransaction)
 
                     Throw
                 End Try
@@ -414,8 +407,7 @@ Partial Public Class SMSImport
                     stPcsTransaction.Commit()
                     stSmsTransaction.Commit()
                 Catch
-                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                    RollbackOpen(stPcsTransaction, stSmsTransaction)
 
                     Throw
                 End Try
@@ -436,8 +428,7 @@ Partial Public Class SMSImport
 
                     Return resResult
                 Catch
-                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                    RollbackOpen(stPcsTransaction, stSmsTransaction)
 
                     Throw
                 End Try
@@ -653,8 +644,7 @@ Partial Public Class SMSImport
 
                     Return iOrderID
                 Catch
-                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                    RollbackOpen(stPcsTransaction, stSmsTransaction)
 
                     Throw
                 End Try
@@ -685,8 +675,7 @@ Partial Public Class SMSImport
 
                     Return iOrderID
                 Catch
-                    If stPcsTransaction.Connection IsNot Nothing Then stPcsTransaction.Rollback()
-                    If stSmsTransaction.Connection IsNot Nothing Then stSmsTransaction.Rollback()
+                    RollbackOpen(stPcsTransaction, stSmsTransaction)
 
                     Throw
                 End Try
