@@ -13,7 +13,7 @@ Partial Public Class SMSImport
                 Await CancelOrderInternalAsync(scSmsConnection, trSms, soOrder)
                 trSms.Commit()
             Catch
-                trSms.Rollback()
+                RollbackOpen(trSms)
                 ' A bare Throw keeps the original exception and its stack trace after the
                 ' rollback.
                 Throw

@@ -277,7 +277,7 @@ Partial Public Class SMSImport
 
                 stSmsTransaction.Commit()
             Catch
-                stSmsTransaction.Rollback()
+                RollbackOpen(stSmsTransaction)
 
                 Throw
             End Try
