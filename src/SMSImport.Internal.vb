@@ -93,6 +93,18 @@ Partial Public Class SMSImport
     End Sub
 
     ''' <summary>
+    ''' Closes the client, or aborts it when a failed call has faulted its channel, since Close
+    ''' would then throw and hide the real error.
+    ''' </summary>
+    Private Shared Sub CloseOrAbort(coClient As ServiceModel.ICommunicationObject)
+        If coClient.State = ServiceModel.CommunicationState.Faulted Then
+            coClient.Abort()
+        Else
+            coClient.Close()
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Returns the SHA-256 hash of the challenge followed by the password, UTF-8 encoded, as 64
     ''' uppercase hex characters. Swapping the order of challenge and password changes the result.
     ''' </summary>

@@ -113,11 +113,7 @@ Partial Public Class SMSImport
                 ' the Finally still closes or aborts the channel and the result is never examined.
                 upResult = svcClient.Receive(chChallenge.Nonce, strAuth, soReceiverOrder)
             Finally
-                If svcClient.State = CommunicationState.Faulted Then
-                    svcClient.Abort()
-                Else
-                    svcClient.Close()
-                End If
+                CloseOrAbort(svcClient)
             End Try
 
             If Not upResult.Successful Then
@@ -570,11 +566,7 @@ Partial Public Class SMSImport
                 ' The payload ID, branch ID and axis value are passed through unchanged.
                 upResult = svcClient.Receive(chChallenge.Nonce, strAuth, soReceiverOrder, strRequestPayloadID, strSpotlessBranchID, strMincomAxis)
             Finally
-                If svcClient.State = CommunicationState.Faulted Then
-                    svcClient.Abort()
-                Else
-                    svcClient.Close()
-                End If
+                CloseOrAbort(svcClient)
             End Try
 
             If Not upResult.Successful Then
